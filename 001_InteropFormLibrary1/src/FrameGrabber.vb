@@ -215,7 +215,7 @@ Public Class FrameGrabber
         vidWin = New VidWin
 
         bufHandle = GCHandle.Alloc(buffer, GCHandleType.Pinned)
-        bufPtr = bufHandle.AddrOfPinnedObject.ToInt32
+        bufPtr = bufHandle.AddrOfPinnedObject
 
         btnStartVideoRecording.Enabled = False
         btnStartAutoSnapshot.Enabled = False
@@ -300,7 +300,7 @@ Public Class FrameGrabber
         tmpBuffer = New Byte(BUFFER_SIZE) {}
 
         bufHandle = GCHandle.Alloc(buffer, GCHandleType.Pinned)
-        bufPtr = bufHandle.AddrOfPinnedObject.ToInt32
+        bufPtr = bufHandle.AddrOfPinnedObject
 
         '=== Set Notify ====
         S2253_SetNotify(Me.Handle, 32770, 0)
@@ -526,7 +526,7 @@ Public Class FrameGrabber
         End If
         Dim TestFilename As String = filename & "TEST.bmp"
         bufHandle = GCHandle.Alloc(buffer, GCHandleType.Pinned)
-        bufPtr = bufHandle.AddrOfPinnedObject.ToInt32
+        bufPtr = bufHandle.AddrOfPinnedObject
 
         '=== Get Sample ===
 
@@ -766,7 +766,7 @@ Public Class FrameGrabber
         ' Writes only the low two bytes, little-endian, which gives the "BM" signature.
         sw.Write(BitConverter.GetBytes(ivalue), 0, 2)
 
-        lvalue = CLng(stride * bmHeight / bits + 54)
+        lvalue = CLng(stride * bmHeight + 54)
         sw.Write(BitConverter.GetBytes(lvalue), 0, 4)
         ivalue = 0
         sw.Write(BitConverter.GetBytes(ivalue), 0, 2)
@@ -798,7 +798,7 @@ Public Class FrameGrabber
         sw.Write(BitConverter.GetBytes(ivalue), 0, 2)
         lvalue = 0
         sw.Write(BitConverter.GetBytes(lvalue), 0, 4)
-        lvalue = CLng(stride * bmHeight / bits)
+        lvalue = CLng(stride * bmHeight)
         sw.Write(BitConverter.GetBytes(lvalue), 0, 4)
         ' About 72 dots per inch, expressed in pixels per meter.
         lvalue = 2835

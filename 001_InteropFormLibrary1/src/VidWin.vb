@@ -8,7 +8,9 @@ Public Class VidWin
     Private Sub WinVid_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         ' Redraws the native video at client origin on every paint.
-        mid2253.S2253_RepaintWindow(New IntPtr(e.Graphics.GetHdc().ToInt32()), 0, 0)
+        Dim hdc As IntPtr = e.Graphics.GetHdc()
+        mid2253.S2253_RepaintWindow(hdc, 0, 0)
+        e.Graphics.ReleaseHdc(hdc)
 
 
     End Sub

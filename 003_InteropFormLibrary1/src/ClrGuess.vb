@@ -260,7 +260,7 @@ Public Class ClrGuess
                         'Read the pipe output
                         If WindowsAPIs.ReadFile(CurrentOutputHandle, buf, buf.Length, bytesRead, 0) Then
                             'Display output if we read anything
-                            WriteToOutputBox(System.Text.Encoding.GetEncoding(850).GetString(buf) & vbCrLf)
+                            WriteToOutputBox(System.Text.Encoding.GetEncoding(850).GetString(buf, 0, bytesRead) & vbCrLf)
                         Else
                             WriteToOutputBox("There was a problem reading the process output. The last error reported was: " & (New System.ComponentModel.Win32Exception()).Message)
                             Exit Do
@@ -310,6 +310,8 @@ Public Class ClrGuess
                 Case WindowsAPIs.WAIT_TIMEOUT
                     'Timed out, just go round the loop again
                     Debug.WriteLine("Continue reason = timed out")
+                    ' Where the input signal can't be waited on, a close request is seen here.
+                    If Me.StopMonitoring Then Exit Do
 
                 Case WindowsAPIs.WAIT_FAILED
                     'Something went wrong
