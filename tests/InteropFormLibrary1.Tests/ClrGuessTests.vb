@@ -62,29 +62,39 @@ Public Class ClrGuessTests
         Return New MunsellGuess().estimateMunsellColor(scaled)
     End Function
 
-    ''' <summary>Sends a g line in mode 4 and waits for its answer, which can take the output thread's 10 s wait.</summary>
+    ''' <summary>Sends a g line in mode 4 and waits for its answer, which the output thread reads 600 ms after the write.</summary>
     Private Function Guess(ByVal input As String) As String
         UI.Run(Sub()
                    proxy.mode = 4
                    proxy.Output = ""
                    proxy.Input = input
                End Sub)
-        Assert.True(UI.WaitFor(Function() proxy.Output <> "", 15000))
+        Assert.True(UI.WaitFor(Function() proxy.Output <> "", 3000))
         Return proxy.Output.Trim()
     End Function
 
-    <Fact>
-    Public Sub AReadingComesBackAsOutputAndIsLoggedWithItsDepth()
+    ''' <summary>Sets the depth and DepthIncreased as the host does before a reading, a few seconds after the last, when the output thread waits again.</summary>
+    Private Sub Descend(ByVal depth As Integer)
+        Thread.Sleep(2000)
         UI.Run(Sub()
-                   proxy.Depth = 1234
+                   proxy.Depth = depth
                    proxy.DepthIncreased = 1
                End Sub)
-        Dim code As String = Expected({400, 380, 300, 1100})
-        Assert.Equal(code, Guess("g 400 380 300 1100"))
-        Assert.Equal("MUNSELL CODE: " & code, Text("lblMunsell").Trim())
-        Assert.Contains("DEPTH: 012.34 meters,   MUNSELL COLOR: " & code, Text("OutputBox"))
+    End Sub
+
+    <Fact>
+    Public Sub AReadingComesBackAsOutputAndIsLoggedWithItsDepth()
+        Dim first As String = Expected({400, 380, 300, 1100})
+        Dim second As String = Expected({300, 150, 100, 600})
+        Descend(1234)
+        Assert.Equal(first, Guess("g 400 380 300 1100"))
+        Assert.Equal("MUNSELL CODE: " & first, Text("lblMunsell").Trim())
         Assert.Equal(0, proxy.DepthIncreased)
         Assert.Equal({False, False}, CalibrationButtonsEnabled())
+        Descend(1300)
+        Assert.Equal(second, Guess("g 300 150 100 600"))
+        Assert.Equal({"DEPTH: 012.34 meters,   MUNSELL COLOR: " & first, "DEPTH: 013.00 meters,   MUNSELL COLOR: " & second},
+                     Text("OutputBox").Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(line) line.StartsWith("DEPTH")).Select(Function(line) line.Trim()))
     End Sub
 
     <Fact>
