@@ -51,8 +51,24 @@ Public Module mid2253
         MID2253_OSDTYPE_TEXT
     End Enum
 
-    ''' <summary>Boards plugged in: MID2253_DEVICES, else 1. Set it to unplug the board or plug it back in.</summary>
-    Public Devices As Integer = If(Environment.GetEnvironmentVariable("MID2253_DEVICES"), "1")
+    Private boards As Integer = If(Environment.GetEnvironmentVariable("MID2253_DEVICES"), "1")
+
+    ''' <summary>
+    ''' Boards plugged in: MID2253_DEVICES, else 1. Set it to unplug the board or plug it back in: a
+    ''' change sends NotifyMessage to NotifyWindow on that window's thread, as the driver does.
+    ''' </summary>
+    Public Property Devices As Integer
+        Get
+            Return boards
+        End Get
+        Set(ByVal value As Integer)
+            Dim changed As Boolean = value <> boards
+            boards = value
+            Dim window As Control = Control.FromHandle(NotifyWindow)
+            Dim notification As Message = Message.Create(NotifyWindow, NotifyMessage, IntPtr.Zero, IntPtr.Zero)
+            If changed AndAlso window IsNot Nothing Then window.BeginInvoke(Sub() window.WindowTarget.OnMessage(notification))
+        End Set
+    End Property
     Public Const SerialNumber As UInteger = 2253001
     Public Const Firmware As Integer = 259
     Public IsOpen As Boolean

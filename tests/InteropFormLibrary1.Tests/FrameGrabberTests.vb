@@ -211,8 +211,7 @@ Public Class FrameGrabberTests
         Show(Sub(host) host.RecordingMode = 2)
         Scroll("sldBrightness", 90)
         mid2253.Devices = 0
-        UI.Run(Sub() GetType(Form).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {Message.Create(form.Handle, 32770, IntPtr.Zero, IntPtr.Zero)}))
-        Assert.Equal(0, proxy.SensorayPresent)
+        Assert.True(UI.WaitFor(Function() proxy.SensorayPresent = 0, 1000))
         Assert.False(mid2253.IsOpen)
         Assert.Equal({False, False, False}, CaptureButtonsEnabled())
         Thread.Sleep(200)
