@@ -145,8 +145,9 @@ BOOL CloseHandle(HANDLE handle)
     return handle != NULL && (intptr_t)handle <= INT_MAX && close(FD(handle)) == 0;
 }
 
-/* Set by WriteFile, taken by WaitForMultipleObjects for a handle that is none of its own. */
-static int writtenSinceWait;
+/* WriteFile's writes so far, and those that the calling thread's waits have seen. */
+static unsigned writes;
+static __thread unsigned writesSeen;
 
 BOOL WriteFile(HANDLE file, const char *buffer, DWORD count, DWORD *written, void *overlapped)
 {
@@ -157,7 +158,7 @@ BOOL WriteFile(HANDLE file, const char *buffer, DWORD count, DWORD *written, voi
         total += (DWORD)n;
     }
     if (written) *written = total;
-    __atomic_store_n(&writtenSinceWait, 1, __ATOMIC_SEQ_CST);
+    __atomic_add_fetch(&writes, 1, __ATOMIC_SEQ_CST);
     return 1;
 }
 
@@ -183,8 +184,8 @@ BOOL PeekNamedPipe(HANDLE pipe, void *buffer, DWORD size, DWORD *bytesRead, DWOR
 
 /* A process handle is signalled once its process has ended; a pipe handle never is. A handle that
  * is none of these, such as the event that the Munsell Data form sets right after each write, is
- * taken as signalled once WriteFile has written since the last wait that returned for such a
- * handle. */
+ * taken as signalled once WriteFile has written since the calling thread's last wait returned for
+ * such a handle, so that each form's output thread sees every write. */
 DWORD WaitForMultipleObjects(DWORD count, const HANDLE *handles, BOOL all, DWORD milliseconds)
 {
     struct timespec tick = {0, 10 * 1000 * 1000};
@@ -192,8 +193,10 @@ DWORD WaitForMultipleObjects(DWORD count, const HANDLE *handles, BOOL all, DWORD
         for (DWORD i = 0; i < count; i++) {
             if ((intptr_t)handles[i] < 0 && waitpid(-(pid_t)(intptr_t)handles[i], NULL, WNOHANG) != 0)
                 return WAIT_OBJECT_0 + i;
-            if ((intptr_t)handles[i] > INT_MAX && __atomic_exchange_n(&writtenSinceWait, 0, __ATOMIC_SEQ_CST))
+            if ((intptr_t)handles[i] > INT_MAX && writesSeen != __atomic_load_n(&writes, __ATOMIC_SEQ_CST)) {
+                writesSeen = __atomic_load_n(&writes, __ATOMIC_SEQ_CST);
                 return WAIT_OBJECT_0 + i;
+            }
         }
         if (waited >= milliseconds) return WAIT_TIMEOUT;
         nanosleep(&tick, NULL);
