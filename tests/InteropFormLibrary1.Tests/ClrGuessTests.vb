@@ -73,26 +73,26 @@ Public Class ClrGuessTests
         Return proxy.Output.Trim()
     End Function
 
-    ''' <summary>Sets the depth and DepthIncreased as the host does before a reading, a few seconds after the last, when the output thread waits again.</summary>
-    Private Sub Descend(ByVal depth As Integer)
+    ''' <summary>Sends a reading at a depth as the host does, a few seconds after the last, when the output thread waits again, and waits until the form has logged it.</summary>
+    Private Function Reading(ByVal depth As Integer, ByVal input As String) As String
         Thread.Sleep(2000)
         UI.Run(Sub()
                    proxy.Depth = depth
                    proxy.DepthIncreased = 1
                End Sub)
-    End Sub
+        Dim code As String = Guess(input)
+        Assert.True(UI.WaitFor(Function() proxy.DepthIncreased = 0))
+        Return code
+    End Function
 
     <Fact>
     Public Sub AReadingComesBackAsOutputAndIsLoggedWithItsDepth()
         Dim first As String = Expected({400, 380, 300, 1100})
         Dim second As String = Expected({300, 150, 100, 600})
-        Descend(1234)
-        Assert.Equal(first, Guess("g 400 380 300 1100"))
+        Assert.Equal(first, Reading(1234, "g 400 380 300 1100"))
         Assert.Equal("MUNSELL CODE: " & first, Text("lblMunsell").Trim())
-        Assert.Equal(0, proxy.DepthIncreased)
         Assert.Equal({False, False}, CalibrationButtonsEnabled())
-        Descend(1300)
-        Assert.Equal(second, Guess("g 300 150 100 600"))
+        Assert.Equal(second, Reading(1300, "g 300 150 100 600"))
         Assert.Equal({"DEPTH: 012.34 meters,   MUNSELL COLOR: " & first, "DEPTH: 013.00 meters,   MUNSELL COLOR: " & second},
                      Text("OutputBox").Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Where(Function(line) line.StartsWith("DEPTH")).Select(Function(line) line.Trim()))
     End Sub
