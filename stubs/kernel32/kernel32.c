@@ -190,11 +190,12 @@ DWORD WaitForMultipleObjects(DWORD count, const HANDLE *handles, BOOL all, DWORD
 {
     struct timespec tick = {0, 10 * 1000 * 1000};
     for (DWORD waited = 0;; waited += 10) {
+        unsigned written = __atomic_load_n(&writes, __ATOMIC_SEQ_CST);
         for (DWORD i = 0; i < count; i++) {
             if ((intptr_t)handles[i] < 0 && waitpid(-(pid_t)(intptr_t)handles[i], NULL, WNOHANG) != 0)
                 return WAIT_OBJECT_0 + i;
-            if ((intptr_t)handles[i] > INT_MAX && writesSeen != __atomic_load_n(&writes, __ATOMIC_SEQ_CST)) {
-                writesSeen = __atomic_load_n(&writes, __ATOMIC_SEQ_CST);
+            if ((intptr_t)handles[i] > INT_MAX && writesSeen != written) {
+                writesSeen = written;
                 return WAIT_OBJECT_0 + i;
             }
         }

@@ -62,11 +62,11 @@ Public Module mid2253
             Return boards
         End Get
         Set(ByVal value As Integer)
-            Dim changed As Boolean = value <> boards
+            If value = boards Then Return
             boards = value
             Dim window As Control = Control.FromHandle(NotifyWindow)
             Dim notification As Message = Message.Create(NotifyWindow, NotifyMessage, IntPtr.Zero, IntPtr.Zero)
-            If changed AndAlso window IsNot Nothing Then window.BeginInvoke(Sub() window.WindowTarget.OnMessage(notification))
+            If window IsNot Nothing Then window.BeginInvoke(Sub() window.WindowTarget.OnMessage(notification))
         End Set
     End Property
     Public Const SerialNumber As UInteger = 2253001
