@@ -332,6 +332,10 @@ Public Class ClrGuess
     End Sub
 
     Private Sub WriteToOutputBox(ByVal message As String)
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(Of String)(AddressOf WriteToOutputBox), message)
+            Return
+        End If
         ' Only GetData output is shown; text read in any other mode is dropped.
         If mode = GetData Then
             ' Depth is in hundredths of a metre, so 1234 shows as 012.34.

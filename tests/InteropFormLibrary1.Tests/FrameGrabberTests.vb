@@ -212,7 +212,7 @@ Public Class FrameGrabberTests
         Scroll("sldBrightness", 90)
         mid2253.Devices = 0
         Assert.True(UI.WaitFor(Function() proxy.SensorayPresent = 0, 1000))
-        Assert.False(mid2253.IsOpen)
+        Assert.False(mid2253.Running(0))
         Assert.Equal({False, False, False}, CaptureButtonsEnabled())
         Thread.Sleep(200)
         Assert.Equal(0, proxy.SensorayPresent)
