@@ -7,8 +7,8 @@ using Xunit;
 
 public class ClrguessTests
 {
-    /// <summary>Runs clrguess.exe under Mono in its folder, beside clrguess.ini, and returns what it prints.</summary>
-    static string[] Clrguess(string input)
+    /// <summary>Runs clrguess.exe under Mono in its folder, beside clrguess.ini, in the given locale, and returns what it prints.</summary>
+    static string[] Clrguess(string input, string locale = "C")
     {
         var start = new ProcessStartInfo("mono", "clrguess.exe")
         {
@@ -17,6 +17,7 @@ public class ClrguessTests
             RedirectStandardOutput = true,
             UseShellExecute = false,
         };
+        start.EnvironmentVariables["LC_ALL"] = locale;
         using (var process = Process.Start(start))
         {
             process.StandardInput.Write(input);
@@ -47,6 +48,8 @@ public class ClrguessTests
         var code = Expected(new double[] { 120, 98, 75, 300 }, new double[] { 900, 850, 700, 2400 }, new double[] { 400, 380, 300, 1100 });
         Assert.Matches(MunsellGuessTests.MunsellCode, code);
         Assert.Equal(new[] { code }, output);
+        // A locale that writes decimals with a comma reads the same settings and writes the same code.
+        Assert.Equal(output, Clrguess("w 120 98 75 300\nb 900 850 700 2400\ng 400 380 300 1100\n", "de_DE.UTF-8"));
     }
 
     [Fact]

@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Linq;
 
 namespace ColorProbeValue
@@ -157,15 +158,15 @@ namespace ColorProbeValue
                 hueGuessIndex = 9;
             }
 
-            string hueGuessString = hueGuessPart.ToString("F1") + hueBand[hueGuessIndex] + "-";
+            string hueGuessString = hueGuessPart.ToString("F1", CultureInfo.InvariantCulture) + hueBand[hueGuessIndex] + "-";
 
             // Zero chroma is reported as neutral, with value only and no hue.
             if (chromaGuessBand == 0)
             {
-                return "N-" + valueGuessBand.ToString();
+                return "N-" + valueGuessBand.ToString(CultureInfo.InvariantCulture);
             }
 
-            return hueGuessString + valueGuessBand.ToString() + "-" + chromaGuessBand.ToString();
+            return hueGuessString + valueGuessBand.ToString(CultureInfo.InvariantCulture) + "-" + chromaGuessBand.ToString(CultureInfo.InvariantCulture);
         }
 
 

@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Linq;
 
 using ColorProbeValue;
@@ -82,7 +83,7 @@ namespace clrguess
         private static InputScaler ReadInputSettings(IniFile settings, string input)
         {
             int chan = Convert.ToInt16(settings.IniReadValue(input, "channel"));
-            double exp = Convert.ToDouble(settings.IniReadValue(input, "exp"));
+            double exp = Convert.ToDouble(settings.IniReadValue(input, "exp"), CultureInfo.InvariantCulture);
 
             return new InputScaler(chan, exp);
         }
@@ -92,7 +93,7 @@ namespace clrguess
         {
             ProcessSteps steps;
             steps.absoluteLimits = SplitCSV(settings.IniReadValue(output, "limits"));
-            steps.granularity    = Convert.ToDouble(settings.IniReadValue(output, "granularity"));
+            steps.granularity    = Convert.ToDouble(settings.IniReadValue(output, "granularity"), CultureInfo.InvariantCulture);
             steps.postScale      = SplitCSV(settings.IniReadValue(output, "postscale"));
             steps.wrap           = Convert.ToBoolean(settings.IniReadValue(output, "wrap"));
             steps.useSigmoid     = Convert.ToBoolean(settings.IniReadValue(output, "usesigmoid"));
@@ -121,7 +122,7 @@ namespace clrguess
             double[] numbers = new double[splits.Length];
             for (int i = 0; i < splits.Length; i++)
             {
-                numbers[i] = Convert.ToDouble(splits[i]);
+                numbers[i] = Convert.ToDouble(splits[i], CultureInfo.InvariantCulture);
             }
 
             return numbers;
