@@ -299,6 +299,8 @@ Public Class FrameGrabber
         buffer = New Byte(BUFFER_SIZE) {}
         tmpBuffer = New Byte(BUFFER_SIZE) {}
 
+        ' The buffer pinned before, at load or at the last reconnect, is released first.
+        If bufHandle.IsAllocated Then bufHandle.Free()
         bufHandle = GCHandle.Alloc(buffer, GCHandleType.Pinned)
         bufPtr = bufHandle.AddrOfPinnedObject
 
@@ -601,6 +603,7 @@ Public Class FrameGrabber
         bufHandle.Free()
         S2253_Close(-1)
         vidWin.Close()
+        udpClient.Close()
 
     End Sub
 
@@ -686,9 +689,9 @@ Public Class FrameGrabber
     End Sub
 
     ''' <summary>
-    ''' Each 4 input bytes (U, Y0, V, Y1) yield two pixels that share one chroma pair, written as 6
-    ''' output bytes. A 720x480 frame reads 691,200 bytes and writes 1,036,800, which is exactly
-    ''' BUFFER_SIZE. Width must be even.
+    ''' Each 4 input bytes (U, Y0, V, Y1) yield two pixels that share one chroma pair (V is Cr, U is
+    ''' Cb), written as 6 output bytes in the B, G, R order of a 24-bit BMP. A 720x480 frame reads
+    ''' 691,200 bytes and writes 1,036,800, which is exactly BUFFER_SIZE. Width must be even.
     ''' </summary>
     Private Sub UYVYtoRGB(ByRef outBuf() As Byte, ByRef inBuf() As Byte, ByVal height As Integer, ByVal width As Integer)
         Dim x1 As Integer
@@ -713,15 +716,15 @@ Public Class FrameGrabber
                 u = inBuf(inIndex) : inIndex += 1
                 y = inBuf(inIndex) : inIndex += 1
                 v = inBuf(inIndex) : inIndex += 1
-                YUVtoRGPpixels(y, u, v, r, g, b)
-                outBuf(outIndex) = r : outIndex += 1
-                outBuf(outIndex) = g : outIndex += 1
+                YUVtoRGPpixels(y, v, u, r, g, b)
                 outBuf(outIndex) = b : outIndex += 1
+                outBuf(outIndex) = g : outIndex += 1
+                outBuf(outIndex) = r : outIndex += 1
                 y = inBuf(inIndex) : inIndex += 1
-                YUVtoRGPpixels(y, u, v, r, g, b)
-                outBuf(outIndex) = r : outIndex += 1
-                outBuf(outIndex) = g : outIndex += 1
+                YUVtoRGPpixels(y, v, u, r, g, b)
                 outBuf(outIndex) = b : outIndex += 1
+                outBuf(outIndex) = g : outIndex += 1
+                outBuf(outIndex) = r : outIndex += 1
 
             Next
         Next

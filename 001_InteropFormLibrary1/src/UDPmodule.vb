@@ -29,7 +29,7 @@ Public Class UDPmodule
    GC.WaitForPendingFinalizers()
    ReDim data(size)
    bufsize = size
-   MessageBox.Show(data.Length)
+   Debug.WriteLine(data.Length)
   End If
 
 
@@ -53,6 +53,7 @@ Public Class UDPmodule
 
  Public Function open(ByVal dest As String, ByVal port As Int32, ByVal devid As Int32, ByVal strmidx As Int32) As Int32
 
+  If udpClient.Client Is Nothing Then udpClient = New UdpClient
   udpClient.Connect(dest, port)
   ' Set before the callback starts, so the first frames are sent.
   m_open = True
@@ -75,6 +76,7 @@ Public Class UDPmodule
   m_open = False
 
   mid2253.S2253_StopStream(m_devid, m_strmidx)
+  udpClient.Close()
  End Sub
 
 

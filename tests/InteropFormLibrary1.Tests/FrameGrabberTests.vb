@@ -114,11 +114,11 @@ Public Class FrameGrabberTests
 
     <Fact>
     Public Sub SnapshotsSaveTheBoardsFrameAsA24BitBmp()
-        ' A UYVY frame whose top half is white (Y 240, past the top of the range) and bottom half black (Y 16).
+        ' A UYVY frame whose top half is white (Y 240, past the top of the range) and bottom half red (Y 82, U 90, V 240).
         Dim frame(720 * 480 * 2 - 1) As Byte
-        For i As Integer = 0 To frame.Length - 1 Step 2
-            frame(i) = 128
-            frame(i + 1) = If(i < frame.Length \ 2, 240, 16)
+        Dim white As Byte() = {128, 240, 128, 240}, red As Byte() = {90, 82, 240, 82}
+        For i As Integer = 0 To frame.Length - 1
+            frame(i) = If(i < frame.Length \ 2, white, red)(i Mod 4)
         Next
         File.WriteAllBytes(Path.Combine(folder, "frame.uyvy"), frame)
         Environment.SetEnvironmentVariable("MID2253_FRAME", Path.Combine(folder, "frame.uyvy"))
@@ -134,7 +134,7 @@ Public Class FrameGrabberTests
         Using image As New Bitmap(snapshot)
             Assert.Equal(New Size(720, 480), image.Size)
             Assert.Equal(Color.FromArgb(255, 255, 255).ToArgb(), image.GetPixel(0, 0).ToArgb())
-            Assert.Equal(Color.FromArgb(0, 0, 0).ToArgb(), image.GetPixel(719, 479).ToArgb())
+            Assert.Equal(Color.FromArgb(255, 0, 0).ToArgb(), image.GetPixel(719, 479).ToArgb())
         End Using
 
         File.Delete(snapshot)
@@ -261,7 +261,8 @@ Public Class FrameGrabberTests
 
     <Fact>
     Public Sub UdpModuleSendsEachCallbackAsOneDatagramUntilClosed()
-        Dim data As Byte() = Enumerable.Range(0, 1000).Select(Function(i) CByte(i Mod 251)).ToArray()
+        ' More than the module's first buffer of 1024 bytes, which it grows to fit.
+        Dim data As Byte() = Enumerable.Range(0, 1500).Select(Function(i) CByte(i Mod 251)).ToArray()
         File.WriteAllBytes(Path.Combine(folder, "frame.uyvy"), data)
         Environment.SetEnvironmentVariable("MID2253_FRAME", Path.Combine(folder, "frame.uyvy"))
         Using receiver As New Sockets.UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
