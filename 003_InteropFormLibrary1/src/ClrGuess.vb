@@ -180,6 +180,9 @@ Public Class ClrGuess
 
         'Clean up unusable handles
         WindowsAPIs.CloseHandle(pi.hThread)
+        si.hStdInput.Close()
+        si.hStdOutput.Close()
+        si.hStdError.Close()
 
         'Make sure the process ID and handle were returned
         If pi.dwProcessId = 0 OrElse pi.hProcess = IntPtr.Zero Then
@@ -239,6 +242,8 @@ Public Class ClrGuess
                 'Sleep - We don't need the output instantly, and this avoids
                 'the issue of eating cpu time in a tight loop
                 System.Threading.Thread.Sleep(600)
+                ' A close while sleeping has closed the pipes, so they are not read again.
+                If Me.StopMonitoring Then Exit Do
 
                 'initialise a few variables
                 Dim buf(0) As Byte
@@ -316,6 +321,7 @@ Public Class ClrGuess
                 Case WindowsAPIs.WAIT_FAILED
                     'Something went wrong
                     Debug.WriteLine("WaitForMultipleObjects failed. Last error = " & (New System.ComponentModel.Win32Exception()).Message)
+                    Exit Do
 
             End Select
 
@@ -326,7 +332,7 @@ Public Class ClrGuess
 
 
     Private Sub DestroyHandles()
-        If Not CurrentProcessHandle = IntPtr.Zero Then WindowsAPIs.CloseHandle(CurrentProcessHandle)
+        If Not CurrentProcessHandle = IntPtr.Zero Then WindowsAPIs.CloseHandle(CurrentProcessHandle) : CurrentProcessHandle = IntPtr.Zero
         If Not (CurrentInputHandle Is Nothing OrElse CurrentInputHandle.IsClosed) Then CurrentInputHandle.Close()
         If Not (CurrentOutputHandle Is Nothing OrElse CurrentOutputHandle.IsClosed) Then CurrentOutputHandle.Close()
     End Sub
@@ -370,7 +376,7 @@ Public Class ClrGuess
         Count = 0
         StartProcessAndMonitor()
         ' Quotes are stripped from Path so it cannot end the quoted argument early.
-        SendInput("CD """ & Replace(Path, """", "") & """")
+        SendInput("CD /D """ & Replace(Path, """", "") & """")
         ' The tool runs inside cmd.exe, so every later SendInput goes to the tool's stdin.
         SendInput("clrguess.exe")
         Timer1.Enabled = True

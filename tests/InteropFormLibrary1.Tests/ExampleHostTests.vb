@@ -15,8 +15,11 @@ Public Class ExampleHostTests
             host.StandardInput.WriteLine("ClrGuess.Show")
             host.StandardInput.WriteLine("ClrGuess.mode=4")
             Thread.Sleep(2000)
+            ' A reading just before the close: the output thread, asleep before it reads the answer, must leave the closed pipes alone.
+            host.StandardInput.WriteLine("ClrGuess.Input=g 400 380 300 1100")
+            Thread.Sleep(200)
             host.StandardInput.WriteLine("ClrGuess.Close")
-            ' The form's output thread sees the close when its 10 s wait ends, and must leave the closed pipes alone.
+            ' The output thread sees the close when its 10 s wait ends.
             Thread.Sleep(12000)
             host.StandardInput.WriteLine("?ClrGuess.mode")
             host.StandardInput.Close()
