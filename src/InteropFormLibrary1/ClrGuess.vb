@@ -362,7 +362,7 @@ Public Class ClrGuess
 
 
     End Sub
-    Private Sub ClrGuessGui_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub ClrGuess_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         DestroyHandles()
         ' StopMonitoring is set before the signal so the woken thread exits instead of looping
         ' again.
@@ -370,7 +370,7 @@ Public Class ClrGuess
         ThreadSignal.Set()
 
     End Sub
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ClrGuess_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         'IDLE ON INITIAL STARTUP
         Count = 0

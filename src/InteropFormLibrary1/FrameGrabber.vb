@@ -191,7 +191,7 @@ Public Class FrameGrabber
     ''' Keeps vidWin docked just below this form and reports the new position back to the host
     ''' through VCPTLeft and VCPTTop.
     ''' </summary>
-    Private Sub Form1_Move(sender As Object, e As System.EventArgs) Handles MyBase.Move
+    Private Sub FrameGrabber_Move(sender As Object, e As System.EventArgs) Handles MyBase.Move
         If DoNotChange = False Then
             vidWin.Left = Me.Left
             vidWin.Top = Me.Top + Me.Height + BorderWidth
@@ -202,13 +202,13 @@ Public Class FrameGrabber
         End If
     End Sub
 
-    Private Sub Form1_Click(sender As Object, e As System.EventArgs) Handles MyBase.Click
+    Private Sub FrameGrabber_Click(sender As Object, e As System.EventArgs) Handles MyBase.Click
         vidWin.BringToFront()
     End Sub
 
-    Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrameGrabber_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
-        SetForm1Focus = False
+        SetFrameGrabberFocus = False
 
         ' The frame width outside the client area, used as the gap between this form and vidWin.
         BorderWidth = Me.Width - Me.ClientSize.Width
@@ -369,9 +369,9 @@ Public Class FrameGrabber
         Dim rc As Integer
         Dim actual As UInteger
         Dim hueByte As Byte
-        If SetForm1Focus = True Then
+        If SetFrameGrabberFocus = True Then
             Me.Focus()
-            SetForm1Focus = False
+            SetFrameGrabberFocus = False
         End If
 
         ' Negative modes only update the label; only the positive modes 1 to 4 below drive the
@@ -390,7 +390,7 @@ Public Class FrameGrabber
         End If
 
         If SetScreenPosition = 1 Then
-            ' Assigning Left fires Form1_Move before Top is set, which would write the old Top
+            ' Assigning Left fires FrameGrabber_Move before Top is set, which would write the old Top
             ' back into VCPTTop. DoNotChange blocks that until both values are applied.
             DoNotChange = True
             Me.Left = VCPTLeft
@@ -591,7 +591,7 @@ Public Class FrameGrabber
 
     End Sub
 
-    Private Sub Form1_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub FrameGrabber_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         '=== Cleanup  ===
         Timer1.Enabled = False
 
@@ -661,7 +661,7 @@ Public Class FrameGrabber
     ''' Fixed-point YCbCr to RGB: each coefficient is the real factor times 65536, and &gt;&gt; 16
     ''' divides back out. For Y=235 with neutral chroma, iY=219 and R = 76309*219 &gt;&gt; 16 = 255.
     ''' </summary>
-    Private Sub YUVtoRGPpixels(ByVal Y As Integer, ByVal Cr As Integer, ByVal Cb As Integer, ByRef pR As Byte, ByRef pG As Byte, ByRef pB As Byte)
+    Private Sub YUVtoRGBpixels(ByVal Y As Integer, ByVal Cr As Integer, ByVal Cb As Integer, ByRef pR As Byte, ByRef pG As Byte, ByRef pB As Byte)
         Dim R As Integer
         Dim G As Integer
         Dim B As Integer
@@ -716,12 +716,12 @@ Public Class FrameGrabber
                 u = inBuf(inIndex) : inIndex += 1
                 y = inBuf(inIndex) : inIndex += 1
                 v = inBuf(inIndex) : inIndex += 1
-                YUVtoRGPpixels(y, v, u, r, g, b)
+                YUVtoRGBpixels(y, v, u, r, g, b)
                 outBuf(outIndex) = b : outIndex += 1
                 outBuf(outIndex) = g : outIndex += 1
                 outBuf(outIndex) = r : outIndex += 1
                 y = inBuf(inIndex) : inIndex += 1
-                YUVtoRGPpixels(y, v, u, r, g, b)
+                YUVtoRGBpixels(y, v, u, r, g, b)
                 outBuf(outIndex) = b : outIndex += 1
                 outBuf(outIndex) = g : outIndex += 1
                 outBuf(outIndex) = r : outIndex += 1

@@ -5,5 +5,5 @@ Module Module1
 ''' <summary>
 ''' Module-level flag shared across the library, set by VidWin.
 ''' </summary>
-Public SetForm1Focus As Boolean
+Public SetFrameGrabberFocus As Boolean
 End Module

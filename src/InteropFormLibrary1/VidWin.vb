@@ -5,7 +5,7 @@ Imports System.Windows
 Public Class VidWin
 
 
-    Private Sub WinVid_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
+    Private Sub VidWin_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
         ' Redraws the native video at client origin on every paint.
         Dim hdc As IntPtr = e.Graphics.GetHdc()
@@ -17,6 +17,6 @@ Public Class VidWin
 
     Private Sub VidWin_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Click
         ' Clicking the video sets the shared focus flag.
-        SetForm1Focus = True
+        SetFrameGrabberFocus = True
     End Sub
 End Class
