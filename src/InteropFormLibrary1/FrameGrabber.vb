@@ -260,7 +260,7 @@ Public Class FrameGrabber
         S2253_GetParam(MID2253_PARAM.MID2253_PARAM_FIRMWARE, version, 0, 0)
         lblBdInfoIndex.Text = 0
         lblBdInfoSN.Text = serialNumber.ToString()
-        lblBdInfoFW.Text() = version.ToString()
+        lblBdInfoFW.Text = version.ToString()
 
 
         '=== Set Clock ===
@@ -305,7 +305,7 @@ Public Class FrameGrabber
         bufPtr = bufHandle.AddrOfPinnedObject
 
         '=== Set Notify ====
-        S2253_SetNotify(Me.Handle, 32770, 0)
+        S2253_SetNotify(Me.Handle, WM_DEVICEEVENT, 0)
 
         ' === Set Streaming Callback ===
         streamCB = AddressOf Me.cb
@@ -769,7 +769,7 @@ Public Class FrameGrabber
         ' Writes only the low two bytes, little-endian, which gives the "BM" signature.
         sw.Write(BitConverter.GetBytes(ivalue), 0, 2)
 
-        lvalue = CLng(stride * bmHeight + 54)
+        lvalue = stride * bmHeight + 54
         sw.Write(BitConverter.GetBytes(lvalue), 0, 4)
         ivalue = 0
         sw.Write(BitConverter.GetBytes(ivalue), 0, 2)
@@ -801,7 +801,7 @@ Public Class FrameGrabber
         sw.Write(BitConverter.GetBytes(ivalue), 0, 2)
         lvalue = 0
         sw.Write(BitConverter.GetBytes(lvalue), 0, 4)
-        lvalue = CLng(stride * bmHeight)
+        lvalue = stride * bmHeight
         sw.Write(BitConverter.GetBytes(lvalue), 0, 4)
         ' About 72 dots per inch, expressed in pixels per meter.
         lvalue = 2835

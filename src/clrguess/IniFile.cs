@@ -32,7 +32,7 @@ namespace clrguess
 			// is why long weight lists are split across numbered keys.
 			StringBuilder temp = new StringBuilder(255);
 			// A missing key returns the default "", not null.
-			int i = GetPrivateProfileString(Section, Key, "", temp, 255, path);
+			GetPrivateProfileString(Section, Key, "", temp, 255, path);
 			return temp.ToString();
 
 		}
