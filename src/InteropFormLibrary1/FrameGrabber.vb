@@ -390,8 +390,8 @@ Public Class FrameGrabber
         End If
 
         If SetScreenPosition = 1 Then
-            ' Assigning Left fires FrameGrabber_Move before Top is set, which would write the old Top
-            ' back into VCPTTop. DoNotChange blocks that until both values are applied.
+            ' Assigning Left fires FrameGrabber_Move before Top is set, which would write the old
+            ' Top back into VCPTTop. DoNotChange blocks that until both values are applied.
             DoNotChange = True
             Me.Left = VCPTLeft
             Me.Top = VCPTTop
